@@ -21,11 +21,13 @@ Public Class Form1
             Dim l As Integer
             Dim sLev As String = getCSVField(2, _sXY, ",")
             If sLev = "" Then
+                FullWMSRequest(CNTR_X, CNTR_Y)
                 Else
                     l = ToInt(sLev)
                     ' Rounds down to an even level, e.g. "5" gives 4 and "-1" gives -2.
                     l = Math.Floor(l / 2)
                     l = l * 2
+                    DownloadWMS(l, CNTR_X, CNTR_Y)
 
             End If
             lblOverlay.Text = "Complete!"

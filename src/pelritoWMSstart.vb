@@ -47,7 +47,7 @@ Module pelritoWMSstart
     End Sub
 
 
-    Private Function DownloadWMS(ByVal iLevel As Integer, ByVal dCenterX As Double, ByVal dCentreY As Double) As Integer
+    Public Function DownloadWMS(ByVal iLevel As Integer, ByVal dCenterX As Double, ByVal dCentreY As Double) As Integer
         Dim dStartX As Double
         Dim dStartY As Double
         Dim iTotal As Integer
@@ -75,31 +75,31 @@ Module pelritoWMSstart
         If iLevel < 0 Then iLevel = 0
 
         If iLevel = 0 Then
-            sWMS = "http://203.0.113.10:8080/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=mmtopo_bd&styles=&bbox="
+            sWMS = My.Settings.WMSServer & "/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=mmtopo_bd&styles=&bbox="
             iWidth = 8
             iTileSize = 250
             sWMSLayer = "MasterMap Topo"
 
         ElseIf iLevel = 2 Then
-            sWMS = "http://203.0.113.10:8080/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=os_vml:vml_bd&styles=&bbox="
+            sWMS = My.Settings.WMSServer & "/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=os_vml:vml_bd&styles=&bbox="
             iWidth = 4
             iTileSize = 1000
             sWMSLayer = "OpenMapLocal"
 
         ElseIf iLevel = 4 Then
-            sWMS = "http://203.0.113.10:8080/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
+            sWMS = My.Settings.WMSServer & "/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
             iWidth = 4
             iTileSize = 4000
             sWMSLayer = "OpenData VectorMap"
 
         ElseIf iLevel = 6 Then
-            sWMS = "http://203.0.113.10:8080/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
+            sWMS = My.Settings.WMSServer & "/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
             iWidth = 4
             iTileSize = 25000
             sWMSLayer = "OpenData StrategiPlus"
 
         ElseIf iLevel = 8 Then
-            sWMS = "http://203.0.113.10:8080/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
+            sWMS = My.Settings.WMSServer & "/geoserver/ows/wms?&version=1.1.0&request=GetMap&layers=opendata&styles=&bbox="
             iWidth = 4
             iTileSize = 150000
             sWMSLayer = "OpenData Strategi"

@@ -5,6 +5,7 @@
 
 Module WmsStub
     Private ReadOnly aLayers() As String = {"mmtopo_bd", "os_vml:vml_bd", "opendata"}
+    Private ReadOnly oFont As New Font(FontFamily.GenericSansSerif, 24)
 
     Sub Main(ByVal aArgs() As String)
         Dim sPort As String = If(aArgs.Length > 0, aArgs(0), "8080")
@@ -26,7 +27,7 @@ Module WmsStub
                 Using oImage As New Bitmap(CInt(Val(oQuery("width"))), CInt(Val(oQuery("height"))))
                     Using g As Graphics = Graphics.FromImage(oImage)
                         g.Clear(Color.FromArgb(&HFF000000 Or (Join(aBox, ",").GetHashCode() And &HFFFFFF)))
-                        g.DrawString(sLayer & vbCrLf & Join(aBox, vbCrLf), New Font(FontFamily.GenericSansSerif, 24), Brushes.Black, 10, 10)
+                        g.DrawString(sLayer & vbCrLf & Join(aBox, vbCrLf), oFont, Brushes.Black, 10, 10)
                     End Using
                     oResponse.ContentType = "image/jpeg"
                     oImage.Save(oResponse.OutputStream, Imaging.ImageFormat.Jpeg)

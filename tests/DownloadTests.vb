@@ -93,8 +93,12 @@ Public Class DownloadTests
         Assert.False(File.Exists(Path.Combine(sHome, "WMSRedraw.TXT")))
     End Sub
 
+    ' The window takes the same two paths as main: one level, or with no level all five.
     <Fact>
     Public Sub WindowFetchesTheSameTilesAndCloses()
         Assert.Equal(aLevel0Tiles, Tiles(Run(sWindowExe, sPoint & ",0"), sLevel0))
+        Dim sHome As String = Run(sWindowExe, sPoint)
+        Assert.Equal(9, Tiles(sHome, "WMS5-OpenData Strategi/WMS8").Length)
+        Assert.Equal("DONE", File.ReadAllText(Path.Combine(sHome, "WMSRedraw.TXT")))
     End Sub
 End Class

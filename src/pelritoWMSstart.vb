@@ -42,7 +42,7 @@ Module pelritoWMSstart
 
         Next
 
-        IO.File.WriteAllLines(sNewFolder & Convert.ToString("\Index.INX"), aOut.ToArray)
+        IO.File.WriteAllLines(sNewFolder & "\Index.INX", aOut.ToArray)
 
     End Sub
 
@@ -132,7 +132,7 @@ Module pelritoWMSstart
 
                 ' The name is the tile's lower-left corner as XxY; RebuildINX parses it back, so
                 ' keep this format.
-                sTitle = strFolder2 & Convert.ToString("/") & nPix.ToString & "x" & nPixY.ToString & ".JPG"
+                sTitle = strFolder2 & "/" & nPix.ToString & "x" & nPixY.ToString & ".JPG"
                 ' The bounding box is minX,minY,maxX,maxY in British National Grid metres; 1000
                 ' pixels across makes a 250 m tile 0.25 m per pixel.
                 sImage = sWMS & nPix.ToString & "," & nPixY.ToString & "," & (nPix + iTileSize).ToString & "," & (nPixY + iTileSize).ToString & "&width=1000&height=1000&srs=EPSG:27700&format=image%2Fjpeg"
@@ -140,7 +140,7 @@ Module pelritoWMSstart
                     ' Existing tiles are skipped, so a rerun fetches only missing ones and iTotal
                     ' counts new tiles only.
                     If File.Exists(sTitle) = False Then
-                        Console.WriteLine(Convert.ToString("req ") & sTitle)
+                        Console.WriteLine("req " & sTitle)
                         myWebClient.DownloadFile(sImage, sTitle)
                         RebuildINX(strFolder2, iTileSize)
                         SendCommand("REDRAW")

@@ -117,12 +117,10 @@ Module pelritoWMSstart
         dStartY = dCentreY - ((iWidth * iTileSize) / 2)
 
         'must be exact multiples of the tile size
-        nPix = (Convert.ToInt32(dStartX / iTileSize) * iTileSize)
-        nStartX = nPix
+        nStartX = (Convert.ToInt32(dStartX / iTileSize) * iTileSize)
         nPixY = (Convert.ToInt32(dStartY / iTileSize) * iTileSize)
 
-        Dim strFolder2 As String = sFolder
-        System.IO.Directory.CreateDirectory(strFolder2)
+        System.IO.Directory.CreateDirectory(sFolder)
 
         iCount = 0
         iTotal = 0
@@ -132,7 +130,7 @@ Module pelritoWMSstart
 
                 ' The name is the tile's lower-left corner as XxY; RebuildINX parses it back, so
                 ' keep this format.
-                sTitle = strFolder2 & "/" & nPix.ToString & "x" & nPixY.ToString & ".JPG"
+                sTitle = sFolder & "/" & nPix.ToString & "x" & nPixY.ToString & ".JPG"
                 ' The bounding box is minX,minY,maxX,maxY in British National Grid metres; 1000
                 ' pixels across makes a 250 m tile 0.25 m per pixel.
                 sImage = sWMS & nPix.ToString & "," & nPixY.ToString & "," & (nPix + iTileSize).ToString & "," & (nPixY + iTileSize).ToString & "&width=1000&height=1000&srs=EPSG:27700&format=image%2Fjpeg"
@@ -142,7 +140,7 @@ Module pelritoWMSstart
                     If File.Exists(sTitle) = False Then
                         Console.WriteLine("req " & sTitle)
                         myWebClient.DownloadFile(sImage, sTitle)
-                        RebuildINX(strFolder2, iTileSize)
+                        RebuildINX(sFolder, iTileSize)
                         SendCommand("REDRAW")
                         iTotal += 1
 
@@ -166,7 +164,7 @@ Module pelritoWMSstart
 
         Next iCount2
 
-        If iTotal > 0 Then RebuildINX(strFolder2, iTileSize)
+        If iTotal > 0 Then RebuildINX(sFolder, iTileSize)
 
         Return iTotal
 

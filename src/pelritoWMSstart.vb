@@ -53,14 +53,14 @@ Module pelritoWMSstart
         Dim iTotal As Integer
         Dim iWidth As Integer = 0
         Dim iTileSize As Integer = 0
-        Dim nPix As Integer
+        Dim nTileX As Integer
         Dim nStartX As Integer
-        Dim nPixY As Integer
+        Dim nTileY As Integer
         Dim iCount As Integer
 
-        Dim sTitle As String
+        Dim sTileFile As String
         Dim sImage As String
-        Dim iCount2 As Integer
+        Dim iRow As Integer
         Dim iCol As Integer
 
         Dim sWMS As String
@@ -118,28 +118,28 @@ Module pelritoWMSstart
 
         'must be exact multiples of the tile size
         nStartX = (Convert.ToInt32(dStartX / iTileSize) * iTileSize)
-        nPixY = (Convert.ToInt32(dStartY / iTileSize) * iTileSize)
+        nTileY = (Convert.ToInt32(dStartY / iTileSize) * iTileSize)
 
         System.IO.Directory.CreateDirectory(sFolder)
 
         iCount = 0
         iTotal = 0
-        For iCount2 = 0 To (iWidth - 1)
-            nPix = nStartX
+        For iRow = 0 To (iWidth - 1)
+            nTileX = nStartX
             For iCol = 0 To (iWidth - 1)
 
                 ' The name is the tile's lower-left corner as XxY; RebuildINX parses it back, so
                 ' keep this format.
-                sTitle = sFolder & "/" & nPix.ToString & "x" & nPixY.ToString & ".JPG"
+                sTileFile = sFolder & "/" & nTileX.ToString & "x" & nTileY.ToString & ".JPG"
                 ' The bounding box is minX,minY,maxX,maxY in British National Grid metres; 1000
                 ' pixels across makes a 250 m tile 0.25 m per pixel.
-                sImage = sWMS & nPix.ToString & "," & nPixY.ToString & "," & (nPix + iTileSize).ToString & "," & (nPixY + iTileSize).ToString & "&width=1000&height=1000&srs=EPSG:27700&format=image%2Fjpeg"
+                sImage = sWMS & nTileX.ToString & "," & nTileY.ToString & "," & (nTileX + iTileSize).ToString & "," & (nTileY + iTileSize).ToString & "&width=1000&height=1000&srs=EPSG:27700&format=image%2Fjpeg"
                 Try
                     ' Existing tiles are skipped, so a rerun fetches only missing ones and iTotal
                     ' counts new tiles only.
-                    If File.Exists(sTitle) = False Then
-                        Console.WriteLine("req " & sTitle)
-                        myWebClient.DownloadFile(sImage, sTitle)
+                    If File.Exists(sTileFile) = False Then
+                        Console.WriteLine("req " & sTileFile)
+                        myWebClient.DownloadFile(sImage, sTileFile)
                         RebuildINX(sFolder, iTileSize)
                         SendCommand("REDRAW")
                         iTotal += 1
@@ -154,15 +154,15 @@ Module pelritoWMSstart
 
                 ' Responses under 1000 bytes are treated as no image and deleted, so a later run
                 ' requests them again.
-                If GetFileLength(sTitle) < 1000 Then DeleteFile(sTitle)
+                If GetFileLength(sTileFile) < 1000 Then DeleteFile(sTileFile)
 
-                nPix += iTileSize
+                nTileX += iTileSize
 
             Next iCol
-            nPixY += iTileSize
+            nTileY += iTileSize
 
 
-        Next iCount2
+        Next iRow
 
         If iTotal > 0 Then RebuildINX(sFolder, iTileSize)
 

@@ -20,15 +20,15 @@ Module pelritoWMSstart
     Private Sub RebuildINX(ByVal sNewFolder As String, ByVal iTileExtentInM As Integer)
         Dim aImgs() As String = Directory.GetFiles(sNewFolder, "*.JPG")
         Dim sLine As String
-        Dim sFileSafe As String
+        Dim sTileName As String
         Dim aXY() As String
         Dim X As Integer
         Dim Y As Integer
         Dim aOut As New List(Of String)
 
         For Each sFile As String In aImgs
-            sFileSafe = Path.GetFileNameWithoutExtension(sFile)
-            aXY = sFileSafe.Split("x"c)
+            sTileName = Path.GetFileNameWithoutExtension(sFile)
+            aXY = sTileName.Split("x"c)
             If aXY.Length >= 2 Then
                 ' A non-numeric part of the name throws before the index is written.
                 X = Convert.ToInt32(aXY(0))
